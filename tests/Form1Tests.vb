@@ -9,14 +9,12 @@ Public Class Form1Tests
     Private WithEvents closer As Windows.Forms.Timer
     Private form As Form1
 
-    ' Shows a new Form1 with this key saved, as the program starts, and waits until its list is loaded.
-    Private Function Start(apiKey As String) As Form1
+    ' Shows a new Form1 with Key saved, as the program starts, and waits until its list is loaded.
+    Private Function Start() As Form1
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-        GoveeGO.My.MySettings.Default.ApiKey = apiKey
-        If closer Is Nothing Then
-            closer = New Windows.Forms.Timer With {.Interval = 50}
-            closer.Start()
-        End If
+        GoveeGO.My.MySettings.Default.ApiKey = Key
+        closer = New Windows.Forms.Timer With {.Interval = 50}
+        closer.Start()
         form = New Form1()
         form.Show()
         WaitFor(Function() form.lstDevices.Items.Count > 0 OrElse messages.Count > 0)
@@ -54,14 +52,14 @@ Public Class Form1Tests
 
     <Fact>
     Sub StartListsTheDevicesOfTheSavedKey()
-        Start(Key)
+        Start()
         Assert.Equal(devices.Select(Function(d) $"{d(2)} | Model: {d(1)} | ID: {d(0)}"), form.lstDevices.Items.Cast(Of String)())
         Assert.Empty(messages)
     End Sub
 
     <Fact>
     Sub TypedKeyIsThereAtTheNextStart()
-        Start(Key).TextBoxApiKey.Text = "typed key"
+        Start().TextBoxApiKey.Text = "typed key"
         form.Close()
         GoveeGO.My.MySettings.Default.Reload()
         form = New Form1()
@@ -72,21 +70,21 @@ Public Class Form1Tests
 
     <Fact>
     Sub ChoosingADeviceShowsItsNameAndModel()
-        Start(Key)
+        Start()
         Dim device = Choose(1)
         Assert.Equal($"Selected: {device(2)} {device(1)}", form.TextBox1.Text)
     End Sub
 
     <Fact>
     Sub StatusShowsThePowerState()
-        Start(Key)
+        Start()
         Choose(1)
         Assert.StartsWith("DEVICE STATUS: OFF" & vbCrLf & "--" & vbCrLf & "{""data"":", Status())
     End Sub
 
     <Fact>
     Sub ToggleTurnsTheChosenDeviceOnAndOff()
-        Start(Key)
+        Start()
         Dim name = Choose(0)(2)
         form.btnToggle.PerformClick()
         WaitFor(Function() form.TextBox1.Text.StartsWith("Success"))
@@ -100,7 +98,7 @@ Public Class Form1Tests
 
     <Fact>
     Sub StatusAndToggleAskForADeviceFirst()
-        Start(Key)
+        Start()
         form.Button1.PerformClick()
         Assert.Equal("Error: Select a device from the list first.", form.TextBox2.Text)
         form.btnToggle.PerformClick()
@@ -110,7 +108,7 @@ Public Class Form1Tests
 
     <Fact>
     Sub WrongKeyReportsTheErrorAndKeepsTheList()
-        Start(Key)
+        Start()
         Dim listed = form.lstDevices.Items.Cast(Of String)().ToList()
         form.TextBoxApiKey.Text = "wrong key"
         form.ListGoveeDevices()
