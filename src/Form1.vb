@@ -87,13 +87,13 @@ Public Class Form1
     ''' </summary>
     Private Sub LoadDevices()
         Try
-            Dim devicesRequest As HttpWebRequest = DirectCast(WebRequest.Create("https://openapi.api.govee.com/router/api/v1/user/devices"), HttpWebRequest)
+            Dim devicesRequest As WebRequest = WebRequest.Create("https://openapi.api.govee.com/router/api/v1/user/devices")
             devicesRequest.Method = "GET"
             devicesRequest.ContentType = "application/json"
             devicesRequest.Headers.Add("Govee-API-Key", TextBoxApiKey.Text)
 
             ' GetResponse throws for error statuses, which the Catch below reports.
-            Dim response = DirectCast(devicesRequest.GetResponse(), HttpWebResponse)
+            Dim response = devicesRequest.GetResponse()
             Using streamReader As New StreamReader(response.GetResponseStream())
                 MessageBox.Show(streamReader.ReadToEnd())
             End Using
