@@ -172,14 +172,13 @@ Public Class Form1
 
     Private Async Sub btnTurnOn_Click(sender As Object, e As EventArgs) Handles btnTurnOn.Click
         Dim url As String = "https://developer-api.govee.com/v1/devices/control"
-        Dim apiKey As String = TextBoxApiKey.Text
         ' This handler always targets this fixed device and model, not the list selection.
         Dim deviceId As String = "00:00:00:00:00:00:00:00"
         Dim model As String = "H5083"
 
         '' Set headers
         client.DefaultRequestHeaders.Clear()
-        client.DefaultRequestHeaders.Add("Govee-API-Key", apiKey)
+        client.DefaultRequestHeaders.Add("Govee-API-Key", TextBoxApiKey.Text)
         ' Define request body
         Dim jsonData As String = "{""device"": """ & deviceId & """," &
         """model"": """ & model & """," &
